@@ -264,15 +264,13 @@ Public Class TLLInterface
     End Function
 
 
-    Private UsageStatusMessage As String = String.Empty
     Public Sub AsyncSendUsageInfo(Optional ByVal strUsageStatus As String = "")
-        UsageStatusMessage = strUsageStatus
         Dim th As Thread = New Thread(AddressOf ThreadingMethod_SendUsageInfo)
         th.TrySetApartmentState(ApartmentState.STA)
-        th.Start()
+        th.Start(strUsageStatus)
     End Sub
-    Private Sub ThreadingMethod_SendUsageInfo()
-        Dim strUsageStatus As String = UsageStatusMessage
+    Private Sub ThreadingMethod_SendUsageInfo(ByVal UsageStatusMessage As Object)
+        Dim strUsageStatus As String = CStr(UsageStatusMessage)
         Dim strLicenseType As String = GetCurrentLicenseType()
 
 
@@ -305,10 +303,11 @@ Public Class TLLInterface
 
     Public Function DeleteLicenseInRegistry() As Boolean
         Try
-            Dim regKey As Microsoft.Win32.RegistryKey = Nothing
+            Dim hive As Microsoft.Win32.RegistryKey = If(_initChunk.RegistryScope = "HKEY_LOCAL_MACHINE", Microsoft.Win32.Registry.LocalMachine, Microsoft.Win32.Registry.CurrentUser)
 
-            regKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(_initChunk.RegistryKey.Substring(1), True)
-            regKey.DeleteValue(_initChunk.RegistryValueName)
+            Using regKey As Microsoft.Win32.RegistryKey = hive.OpenSubKey(_initChunk.RegistryKey.Substring(1), True)
+                regKey.DeleteValue(_initChunk.RegistryValueName)
+            End Using
             _myLicense = Nothing
             Return True
 
