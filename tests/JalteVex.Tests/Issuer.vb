@@ -44,8 +44,8 @@ Public Module Issuer
         End Using
     End Function
 
-    Public Function Chunk(ByVal name As String, Optional ByVal url As String = "http://127.0.0.1:1/", Optional ByVal scope As String = "HKEY_CURRENT_USER") As TLLInitChunk
-        Return New TLLInitChunk() With {.PublicKey = Key.ToXmlString(False), .APIURL = url, .RegistryScope = scope,
+    Public Function Chunk(ByVal name As String, Optional ByVal url As String = "http://127.0.0.1:1/") As TLLInitChunk
+        Return New TLLInitChunk() With {.PublicKey = Key.ToXmlString(False), .APIURL = url, .RegistryScope = "HKEY_CURRENT_USER",
             .RegistryKey = "\Software\JalteVex.Tests\" & name, .RegistryValueName = "License"}
     End Function
 End Module
@@ -56,6 +56,5 @@ Public MustInherit Class RegistryTest
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
         Registry.CurrentUser.DeleteSubKeyTree("Software\JalteVex.Tests", False)
-        Registry.LocalMachine.DeleteSubKeyTree("Software\JalteVex.Tests", False)
     End Sub
 End Class

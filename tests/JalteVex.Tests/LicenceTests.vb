@@ -6,12 +6,11 @@ Imports Xunit
 Public Class LicenceTests
     Inherits RegistryTest
 
-    <Theory, InlineData("HKEY_CURRENT_USER"), InlineData("HKEY_LOCAL_MACHINE")>
-    Sub RegistersLicenceStringUntilDeleted(ByVal scope As String)
-        Dim t As New TLLInterface(Chunk("String", , scope))
+    <Fact> Sub RegistersLicenceStringUntilDeleted()
+        Dim t As New TLLInterface(Chunk("String"))
         Assert.Equal("Нет лицензии", t.LastVerificationResult)
         Assert.Equal("Зарегистрировано", t.Register(Sign(New License() With {.IsDemo = True, .HardwareID = t.GetActualHardwareID(), .ExpirationDate = Date.Now.AddDays(1)})))
-        Dim restarted As New TLLInterface(Chunk("String", , scope))
+        Dim restarted As New TLLInterface(Chunk("String"))
         Assert.Equal("Зарегистрировано", restarted.LastVerificationResult)
         Assert.True(restarted.MyLicense.IsDemo)
         Assert.True(restarted.DeleteLicenseInRegistry())

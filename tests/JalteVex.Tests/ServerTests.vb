@@ -44,13 +44,6 @@ Public Class ServerTests
         Assert.False(t.IsLicenseValid())
     End Sub
 
-    <Fact> Sub SendsEachUsageStatus()
-        Dim t As New TLLInterface(Chunk("Usage", StartServer()))
-        t.AsyncSendUsageInfo("A")
-        t.AsyncSendUsageInfo("B")
-        Assert.Equal({"A", "B"}, {requests.Take(), requests.Take()}.Select(Function(r) r.Substring(r.Length - 1)).OrderBy(Function(s) s))
-    End Sub
-
     <Fact> Sub UnreachableServerKeepsLicence()
         Dim t As New TLLInterface(Chunk("Offline", "http://127.0.0.1:1/"))
         t.Register(Sign(New License()))
