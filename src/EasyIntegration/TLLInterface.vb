@@ -135,8 +135,7 @@ Public Class TLLInterface
     Private Function GetLicenseKeyPath() As String
         Dim AppFolder As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         If Not AppFolder.EndsWith("\") Then AppFolder += "\"
-        Dim LicenseKeyPath As String = AppFolder + Convert.ToString("TLLLicense.key")
-        Return LicenseKeyPath
+        Return AppFolder + "TLLLicense.key"
     End Function
 
     Public Function Register(ByVal strLicense As String) As String
@@ -184,7 +183,7 @@ Public Class TLLInterface
         th.Start()
     End Sub
     Private Sub ThreadingMethod_Reactivation()
-        Dim result As String = Me.ActivateHWID
+        Me.ActivateHWID()
     End Sub
 
     Public Function ActivateHWID() As String
@@ -227,7 +226,7 @@ Public Class TLLInterface
 
     Public Function ActivateSerial(ByVal serial As String, Optional ByVal name As String = "", Optional ByVal surname As String = "", Optional ByVal email As String = "") As String
 
-        Dim Request As String = Convert.ToString("ACTIVATE KEY" + vbNewLine + "HARDWAREID: " + HWID(False) + vbNewLine + "LICENSEKEY: " + serial) + vbNewLine + "NAME: " + name + vbNewLine + "SURNAME: " + surname + vbNewLine + "EMAIL: " + email
+        Dim Request As String = "ACTIVATE KEY" + vbNewLine + "HARDWAREID: " + HWID(False) + vbNewLine + "LICENSEKEY: " + serial + vbNewLine + "NAME: " + name + vbNewLine + "SURNAME: " + surname + vbNewLine + "EMAIL: " + email
         Dim resp As String = HttpHelper.GetHttpResponse(_initChunk.APIURL, Request, "ERROR")
 
         If Register(resp) = "Зарегистрировано" Then
@@ -280,14 +279,14 @@ Public Class TLLInterface
         Catch ex As Exception
         End Try
 
-        Dim Request As String = Convert.ToString("USAGESTATUS" & vbNewLine & _
+        Dim Request As String = "USAGESTATUS" & vbNewLine & _
            "HARDWAREID: " & Me.HWID(False) & vbNewLine & _
            "APIKEY: " & CStr(Me._initChunk.ProductID) & vbNewLine & _
            "LICENSETYPE: " & strLicenseType & vbNewLine & _
-           "VERSION: ") & versionInfo & vbNewLine & _
+           "VERSION: " & versionInfo & vbNewLine & _
            strUsageStatus
 
-        Dim resp As String = HttpHelper.GetHttpResponse(Me._initChunk.APIURL, Request, "ERROR")
+        HttpHelper.GetHttpResponse(Me._initChunk.APIURL, Request, "ERROR")
     End Sub
     Private Function GetCurrentLicenseType() As String
         If Me.MyLicense Is Nothing Then
