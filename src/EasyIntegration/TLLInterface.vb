@@ -52,10 +52,10 @@ Public Class TLLInterface
     End Sub
 #End Region
 
-    Private Rijndeal As Rijndael = New Rijndael()
+    Private _rijndael As Rijndael = New Rijndael()
     Private Sub InitializeLicense(initchunk() As Byte, ChunkKey As String)
         Dim b64 As String = Convert.ToBase64String(initchunk)
-        Dim ini As String = Rijndeal.DecryptString(b64, ChunkKey)
+        Dim ini As String = _rijndael.DecryptString(b64, ChunkKey)
         _initChunk = JsonHelper.JsonDeserialize(Of TLLInitChunk)(ini)
 
         LicenseVerificator.SetPublicKey(_initChunk.PublicKey)
