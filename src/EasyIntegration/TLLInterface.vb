@@ -3,7 +3,7 @@ Imports System.Threading
 Namespace EasyIntegration
 Public Class TLLInterface
 
-    Private FlagBlockComInitialize As Boolean = True
+    Private ComInitializeAllowed As Boolean = True
 
     Public Sub New(initchunk() As Byte, Optional ByVal ChunkKey As String = "CHUNK_KEY_PLACEHOLDER")
         InitializeTranslations()
@@ -34,21 +34,21 @@ Public Class TLLInterface
 
 #Region "COM compatity routine"
     Public Sub ComInitializeObj(chunk As TLLInitChunk)
-        If Not FlagBlockComInitialize Then Throw New Exception("ComInitialization: Already initialized")
+        If Not ComInitializeAllowed Then Throw New Exception("ComInitialization: Already initialized")
         _initChunk = chunk
         LicenseVerificator.SetPublicKey(_initChunk.PublicKey)
         LicenseVerificator.ObfuscationPassword = _initChunk.ObfuscationPass
 
         InitializeDeveloperLicense()
         IsLicenseValid()
-        FlagBlockComInitialize = False
+        ComInitializeAllowed = False
     End Sub
     Public Sub ComInitializeBytes(ByVal initchunk() As Byte, Optional ByVal ChunkKey As String = "CHUNK_KEY_PLACEHOLDER")
-        If Not FlagBlockComInitialize Then Throw New Exception("ComInitialization: Already initialized")
+        If Not ComInitializeAllowed Then Throw New Exception("ComInitialization: Already initialized")
         InitializeLicense(initchunk, ChunkKey)
         InitializeDeveloperLicense()
         IsLicenseValid()
-        FlagBlockComInitialize = False
+        ComInitializeAllowed = False
     End Sub
 #End Region
 
